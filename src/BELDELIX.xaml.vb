@@ -35,7 +35,7 @@ Class MainWindow
     ''' <summary>
     ''' Set only by TcpSend when a reconnect fails, and read by the power commands.
     ''' </summary>
-    Dim TcpDownFLG As String = False                                                                            '--- 通信不能状態フラグ
+    Dim TcpDownFLG As Boolean = False                                                                           '--- 通信不能状態フラグ
 
     Dim Vol As Integer = 0                                                                                      '--- ボリューム値
     ''' <summary>

@@ -1,0 +1,3 @@
+Class Application
+    ' StartupUri in Application.xaml opens MainWindow; the styles there are looked up by MainWindow.
+End Class
