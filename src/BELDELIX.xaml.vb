@@ -373,9 +373,12 @@ Class MainWindow
             tcp.SendTimeout = 1000
 
             ' Wait bounds ConnectAsync to 1000 ms. On timeout the function returns False, with tcp
-            ' holding the unconnected client and ns not reassigned. A refused or failed connect
-            ' makes Wait throw, and the Catch turns that into False as well.
+            ' holding the unconnected client, its socket closed, and ns not reassigned. A refused
+            ' or failed connect makes Wait throw, and the Catch closes the socket and returns False
+            ' as well. Closing only the socket keeps tcp.Client, so TcpSend still sees it as not
+            ' connected and tries again.
             If Not tcp.ConnectAsync(ipAddr.ToString, intPort).Wait(1000) Then                           ' 1000msec 接続できない場合
+                tcp.Client.Close()
                 Return False
             End If
 
@@ -384,6 +387,7 @@ Class MainWindow
             ns.ReadTimeout = 2000
             ns.WriteTimeout = 1000
         Catch ex As Exception
+            tcp.Client.Close()
             Return False
         End Try
 
