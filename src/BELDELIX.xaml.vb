@@ -65,7 +65,7 @@ Class MainWindow
         ' therefore processes all pending layout, rendering and input first, and returns once the
         ' queue reaches this item. PJ_Connect relies on this to paint the "Connecting to" panel
         ' before TcpConnect holds the thread for up to one second.
-        Dim op As DispatcherOperation = Dispatcher.CurrentDispatcher.BeginInvoke(DispatcherPriority.Background, callback, frame)
+        Dispatcher.CurrentDispatcher.BeginInvoke(DispatcherPriority.Background, callback, frame)
         Dispatcher.PushFrame(frame)
     End Sub
 
@@ -248,8 +248,7 @@ Class MainWindow
     Private Sub Btn_PJ_Click(sender As Object, e As RoutedEventArgs) Handles Btn_PJ1.Click, Btn_PJ2.Click, Btn_PJ3.Click, Btn_PJ4.Click
         ' The button names must match the x:Name values Btn_PJ1 to Btn_PJ4; any other name leaves
         ' SelectPJ unchanged.
-        Dim BtnName As String = DirectCast(sender, Button).Name
-        Select Case BtnName
+        Select Case DirectCast(sender, Button).Name
             Case "Btn_PJ1"
                 SelectPJ = "PJ1"
             Case "Btn_PJ2"
@@ -432,9 +431,7 @@ Class MainWindow
             ' Only trailing carriage returns are removed, so the reply must equal strings like
             ' "POWER=ON" exactly. A reply ending in LF or a space matches no Case and falls to
             ' Case Else.
-            Dim receiveString As String = sj.GetString(receiveByte, 0, receiveDataSize).TrimEnd(vbCr)
-
-            Return receiveString
+            Return sj.GetString(receiveByte, 0, receiveDataSize).TrimEnd(vbCr)
 
         Catch ex As Exception
             Return ""
@@ -1014,12 +1011,11 @@ Class MainWindow
     Private Sub Cmd_PWON()
         ' Power is queried first, and POWER=ON is sent only when the reply is neither ON nor
         ' OFF2ON. Pressing on while already on sends nothing more.
-        Dim rc As String = TcpSend("GET=POWER")
-        Select Case rc
+        Select Case TcpSend("GET=POWER")
             Case "POWER=ON", "POWER=OFF2ON"
 
             Case Else
-                rc = TcpSend("POWER=ON")
+                TcpSend("POWER=ON")
                 If Not TcpDownFLG Then
                     ' The timers start only when the link is up. The power LED is re-read after 2
                     ' s, and the full state after 10 s, with the LED blinking until then.
