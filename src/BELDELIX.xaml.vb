@@ -760,12 +760,10 @@ Class MainWindow
             Integer.TryParse(rc.Replace("AVOL=", ""), volLevel)
 
             If volLevel > 0 Then
-                If volLevel > 0 Then
-                    ' volLevel has to stay within 0 to 10, the indices that VolLED holds.
-                    For i As Integer = 1 To volLevel                                                                     ' LED VOL_01～vol ON
-                        VolLED(i).Fill = ClrLedOn
-                    Next
-                End If
+                ' volLevel has to stay within 0 to 10, the indices that VolLED holds.
+                For i As Integer = 1 To volLevel                                                                     ' LED VOL_01～vol ON
+                    VolLED(i).Fill = ClrLedOn
+                Next
             End If
 
             Return True
