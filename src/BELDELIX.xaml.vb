@@ -416,11 +416,11 @@ Class MainWindow
                 End If
             End If
 
-            Dim sj As Encoding = Encoding.GetEncoding("us-ascii")
+            Dim ascii As Encoding = Encoding.GetEncoding("us-ascii")
             ' The command is trimmed and ended with one carriage return. With us-ascii, any
             ' character outside ASCII goes out as "?". Example: " GET=POWER " is sent as the nine
             ' bytes of "GET=POWER" plus CR, ten bytes in all.
-            Dim sendByte As Byte() = sj.GetBytes(PutData.Trim & vbCr)
+            Dim sendByte As Byte() = ascii.GetBytes(PutData.Trim & vbCr)
             ns.Write(sendByte, 0, sendByte.Count)
 
             ' Each command expects its whole reply from one Read of at most 256 bytes (New
@@ -431,7 +431,7 @@ Class MainWindow
             ' Only trailing carriage returns are removed, so the reply must equal strings like
             ' "POWER=ON" exactly. A reply ending in LF or a space matches no Case and falls to
             ' Case Else.
-            Return sj.GetString(receiveByte, 0, receiveDataSize).TrimEnd(vbCr)
+            Return ascii.GetString(receiveByte, 0, receiveDataSize).TrimEnd(vbCr)
 
         Catch ex As Exception
             Return ""
